@@ -68,8 +68,8 @@ Public Class frmMain
         ' Root and config are quoted so paths with spaces stay one argument. With root C:\Srv and
         ' Falcon on: ` -root "C:\Srv" -mod FalconServer +exec "server.cfg"`.
         ServerProcess.StartInfo.Arguments = " -root """ & RootFolder & """" & falcontext & " +exec ""server.cfg"""
-        ServerProcess.EnableRaisingEvents = True
         ServerProcess.Start()
+        ServerProcess.EnableRaisingEvents = True
     End Sub
     Private Sub cmdStop_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdStop.Click
         cmdStop.Enabled = False
