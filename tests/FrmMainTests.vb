@@ -6,7 +6,7 @@ Public Class FrmMainTests
     Private ReadOnly GameFolder As String = Path.GetDirectoryName(New Uri(GetType(FrmMainTests).Assembly.CodeBase).LocalPath)
     Private ReadOnly ServerLog As String = Path.Combine(GameFolder, "server.log")
     Private ReadOnly Settings As Global.Crysis_Wars_Server_Manager.My.MySettings = Global.Crysis_Wars_Server_Manager.My.MySettings.Default
-    Private Form As Global.Crysis_Wars_Server_Manager.frmMain
+    Private Window As Global.Crysis_Wars_Server_Manager.frmMain
 
     Public Sub New()
         File.Delete(ServerLog)
@@ -19,18 +19,18 @@ Public Class FrmMainTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If Form Is Nothing Then Return
-        Form.ServerProcess.EnableRaisingEvents = False
+        If Window Is Nothing Then Return
+        Window.ServerProcess.EnableRaisingEvents = False
         Try
-            Form.ServerProcess.Kill()
+            Window.ServerProcess.Kill()
         Catch ex As Exception
         End Try
-        Form.Dispose()
+        Window.Dispose()
     End Sub
 
     Private Sub Open()
-        Form = New Global.Crysis_Wars_Server_Manager.frmMain()
-        Form.Show()
+        Window = New Global.Crysis_Wars_Server_Manager.frmMain()
+        Window.Show()
     End Sub
 
     Private Sub WaitFor(ByVal condition As Func(Of Boolean))
@@ -57,7 +57,7 @@ Public Class FrmMainTests
     End Function
 
     Private Function LogText() As String
-        Return String.Join(vbLf, Form.lstLog.Items.Cast(Of String)())
+        Return String.Join(vbLf, Window.lstLog.Items.Cast(Of String)())
     End Function
 
     Private Function Member(ByVal name As String) As Reflection.MemberInfo
@@ -70,11 +70,11 @@ Public Class FrmMainTests
         Settings.Falcon = False
         Settings.Use64Bit = True
         Open()
-        Assert.Equal(GameFolder, Form.txtWarsFolder.Text)
-        Assert.Equal("/srv/root", Form.txtRootFolder.Text)
-        Assert.Equal({False, False, False, True}, {Form.chkAutoStart.Checked, Form.chkRestart.Checked, Form.chkFalcon.Checked, Form.chk64Bit.Checked})
-        Assert.True(Form.cmdStart.Enabled)
-        Assert.Equal(0, Form.lstLog.Items.Count)
+        Assert.Equal(GameFolder, Window.txtWarsFolder.Text)
+        Assert.Equal("/srv/root", Window.txtRootFolder.Text)
+        Assert.Equal({False, False, False, True}, {Window.chkAutoStart.Checked, Window.chkRestart.Checked, Window.chkFalcon.Checked, Window.chk64Bit.Checked})
+        Assert.True(Window.cmdStart.Enabled)
+        Assert.Equal(0, Window.lstLog.Items.Count)
     End Sub
 
     <Fact>
@@ -82,20 +82,20 @@ Public Class FrmMainTests
         Settings.AutoStart = True
         Open()
         Assert.EndsWith("Autostarting server", LogText())
-        Assert.False(Form.cmdStart.Enabled)
-        Assert.True(Form.cmdStop.Enabled)
+        Assert.False(Window.cmdStart.Enabled)
+        Assert.True(Window.cmdStop.Enabled)
         Assert.Equal(Started("Bin32", "-root /srv/root -mod FalconServer +exec server.cfg"), ServerLines(1)(0))
     End Sub
 
     <Fact>
     Public Sub StartServerUsesBitnessAndFalcon()
         Open()
-        Form.cmdStart.PerformClick()
+        Window.cmdStart.PerformClick()
         Assert.Equal(Started("Bin32", "-root /srv/root -mod FalconServer +exec server.cfg"), ServerLines(1)(0))
-        Form.cmdStop.PerformClick()
-        Form.chk64Bit.Checked = True
-        Form.chkFalcon.Checked = False
-        Form.cmdStart.PerformClick()
+        Window.cmdStop.PerformClick()
+        Window.chk64Bit.Checked = True
+        Window.chkFalcon.Checked = False
+        Window.cmdStart.PerformClick()
         Assert.Equal(Started("Bin64", "-root /srv/root +exec server.cfg"), ServerLines(2)(1))
         Assert.Contains("Starting server", LogText())
     End Sub
@@ -103,33 +103,33 @@ Public Class FrmMainTests
     <Fact>
     Public Sub StopServerEndsItForGood()
         Open()
-        Form.cmdStart.PerformClick()
+        Window.cmdStart.PerformClick()
         ServerLines(1)
-        Dim server As Integer = Form.ServerProcess.Id
-        Form.cmdStop.PerformClick()
+        Dim server As Integer = Window.ServerProcess.Id
+        Window.cmdStop.PerformClick()
         WaitFor(Function() Not Directory.Exists("/proc/" & server))
         Threading.Thread.Sleep(500)
         Application.DoEvents()
         Assert.EndsWith("Stopping server", LogText())
         Assert.Single(ServerLines(1))
-        Assert.True(Form.cmdStart.Enabled)
-        Assert.False(Form.cmdStop.Enabled)
+        Assert.True(Window.cmdStart.Enabled)
+        Assert.False(Window.cmdStop.Enabled)
     End Sub
 
     <Fact>
     Public Sub CrashRestartsServerOnlyWhenRestartChecked()
         Open()
-        Form.cmdStart.PerformClick()
+        Window.cmdStart.PerformClick()
         ServerLines(1)
-        Process.GetProcessById(Form.ServerProcess.Id).Kill()
+        Process.GetProcessById(Window.ServerProcess.Id).Kill()
         ServerLines(2)
         Assert.Contains("Server crashed" & vbLf & "[", LogText())
         Assert.Contains("Restarting server", LogText())
-        Form.chkRestart.Checked = False
-        Process.GetProcessById(Form.ServerProcess.Id).Kill()
-        WaitFor(Function() Form.cmdStart.Enabled)
+        Window.chkRestart.Checked = False
+        Process.GetProcessById(Window.ServerProcess.Id).Kill()
+        WaitFor(Function() Window.cmdStart.Enabled)
         Assert.EndsWith("Server crashed", LogText())
-        Assert.False(Form.cmdStop.Enabled)
+        Assert.False(Window.cmdStop.Enabled)
         Assert.Equal(2, ServerLines(2).Length)
     End Sub
 
@@ -141,28 +141,28 @@ Public Class FrmMainTests
         Dim refused As Boolean = False
         Using closer As New Timer With {.Interval = 100}
             AddHandler closer.Tick, Sub()
-                                        For Each dialog As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f IsNot Form).ToList()
+                                        For Each dialog As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f IsNot Window).ToList()
                                             refused = True
                                             dialog.Close()
                                         Next
                                     End Sub
             closer.Start()
-            Form.txtWarsFolder.Text = Path.GetTempPath()
-            changed.Invoke(Form, Nothing)
+            Window.txtWarsFolder.Text = Path.GetTempPath()
+            changed.Invoke(Window, Nothing)
         End Using
         Assert.True(refused)
-        Assert.Equal("", warsFolder.GetValue(Form))
-        Form.txtWarsFolder.Text = GameFolder
-        changed.Invoke(Form, Nothing)
-        Assert.Equal(GameFolder, warsFolder.GetValue(Form))
+        Assert.Equal("", warsFolder.GetValue(Window))
+        Window.txtWarsFolder.Text = GameFolder
+        changed.Invoke(Window, Nothing)
+        Assert.Equal(GameFolder, warsFolder.GetValue(Window))
     End Sub
 
     <Fact>
     Public Sub RootFolderIsPassedToServer()
         Open()
-        Form.txtRootFolder.Text = "/srv/other root"
-        CType(Member("FolderPathChanged2"), Reflection.MethodInfo).Invoke(Form, Nothing)
-        Form.cmdStart.PerformClick()
+        Window.txtRootFolder.Text = "/srv/other root"
+        CType(Member("FolderPathChanged2"), Reflection.MethodInfo).Invoke(Window, Nothing)
+        Window.cmdStart.PerformClick()
         Assert.Equal(Started("Bin32", "-root /srv/other root -mod FalconServer +exec server.cfg"), ServerLines(1)(0))
     End Sub
 
@@ -170,11 +170,11 @@ Public Class FrmMainTests
     Public Sub LogStampsLinesAndKeepsTheNewest61()
         Open()
         For i As Integer = 1 To 70
-            Form.Log("line " & i)
+            Window.Log("line " & i)
         Next
-        Assert.Equal(61, Form.lstLog.Items.Count)
-        Assert.EndsWith("] line 10", Form.lstLog.Items(0))
-        Assert.Matches("^\[\d{4}-\d\d-\d\d \d\d:\d\d:\d\d\] line 70$", Form.lstLog.Items(60))
+        Assert.Equal(61, Window.lstLog.Items.Count)
+        Assert.EndsWith("] line 10", Window.lstLog.Items(0))
+        Assert.Matches("^\[\d{4}-\d\d-\d\d \d\d:\d\d:\d\d\] line 70$", Window.lstLog.Items(60))
     End Sub
 
     ' The whole program in its own process, as a user runs it from the game folder: it finds the game
