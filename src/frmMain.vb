@@ -1,8 +1,8 @@
 Option Explicit On
 
 Public Class frmMain
-    Private WarsFolder As String
-    Private RootFolder As String
+    Private WarsFolder As String = ""
+    Private RootFolder As String = ""
     Private AutoStart As Boolean = False
     Private Restart As Boolean = True
     Private Falcon As Boolean = True
@@ -35,7 +35,8 @@ Public Class frmMain
         chkRestart.Checked = Restart
         chkFalcon.Checked = Falcon
         chk64Bit.Checked = Use64Bit
-        ' StartServer leaves the buttons alone, so they are set here as cmdStart_Click does.
+        ' StartServer sets the buttons back only when the server fails to start, so they are set here
+        ' as cmdStart_Click does.
         If AutoStart = True Then
             cmdStart.Enabled = False
             cmdStop.Enabled = True
@@ -68,7 +69,16 @@ Public Class frmMain
         ' Root and config are quoted so paths with spaces stay one argument. With root C:\Srv and
         ' Falcon on: ` -root "C:\Srv" -mod FalconServer +exec "server.cfg"`.
         ServerProcess.StartInfo.Arguments = " -root """ & RootFolder & """" & falcontext & " +exec ""server.cfg"""
-        ServerProcess.Start()
+        Try
+            ServerProcess.Start()
+        Catch ex As Exception
+            ' No server was started (no server under the folder): show it and set the buttons back.
+            Log("Server failed to start: " & ex.Message)
+            ServerRunning = False
+            cmdStart.Enabled = True
+            cmdStop.Enabled = False
+            Exit Sub
+        End Try
         ServerProcess.EnableRaisingEvents = True
     End Sub
     Private Sub cmdStop_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdStop.Click

@@ -152,6 +152,9 @@ Public Class FrmMainTests
         End Using
         Assert.True(refused)
         Assert.Equal("", warsFolder.GetValue(Window))
+        Window.cmdStart.PerformClick()
+        Assert.Contains("Server failed to start", LogText())
+        Assert.True(Window.cmdStart.Enabled And Not Window.cmdStop.Enabled)
         Window.txtWarsFolder.Text = GameFolder
         changed.Invoke(Window, Nothing)
         Assert.Equal(GameFolder, warsFolder.GetValue(Window))
@@ -204,11 +207,23 @@ Public Class FrmMainTests
                 If Not manager.HasExited Then manager.Kill()
             End Try
         End Using
-        Dim saved As XDocument = XDocument.Load(Directory.GetFiles(home, "user.config", SearchOption.AllDirectories).Single())
-        Dim values As Dictionary(Of String, String) = saved...<setting>.ToDictionary(Function(s) s.@name, Function(s) s.<value>.Value)
+        Dim config As String = Directory.GetFiles(home, "user.config", SearchOption.AllDirectories).Single()
+        Dim values As Dictionary(Of String, String) = XDocument.Load(config)...<setting>.ToDictionary(Function(s) s.@name, Function(s) s.<value>.Value)
         Assert.Equal(GameFolder, values("WarsFolder"))
         Assert.Equal(GameFolder, values("RootFolder"))
         Assert.Equal({"False", "True", "True", "True"}, {values("AutoStart"), values("Restart"), values("Falcon"), values("Use64Bit")})
+        ' A settings file that can't be read: the program still opens, finds the game folder and roots
+        ' the server there.
+        File.WriteAllText(config, "<configuration>")
+        Using manager As Process = Process.Start(info)
+            Try
+                Click("Start Server")
+                Assert.Equal(Started("Bin32", "-root " & GameFolder & " -mod FalconServer +exec server.cfg"), ServerLines(3)(2))
+            Finally
+                If Not manager.HasExited Then manager.Kill()
+                Run("pkill", "-f """ & GameFolder & ".Bin""")
+            End Try
+        End Using
     End Sub
 
     Private Function Run(ByVal command As String, ByVal arguments As String) As String
