@@ -97,7 +97,7 @@ Public Class frmMain
             ServerRunning = False
         End If
     End Sub
-    Private Sub txtRootDir_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles txtWarsFolder.MouseDoubleClick
+    Private Sub txtWarsFolder_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles txtWarsFolder.MouseDoubleClick
         FolderBrowser.SelectedPath = Application.StartupPath
         If FolderBrowser.ShowDialog() = Windows.Forms.DialogResult.OK Then
             txtWarsFolder.Text = FolderBrowser.SelectedPath
