@@ -101,10 +101,10 @@ Public Class frmMain
         FolderBrowser.SelectedPath = Application.StartupPath
         If FolderBrowser.ShowDialog() = Windows.Forms.DialogResult.OK Then
             txtWarsFolder.Text = FolderBrowser.SelectedPath
-            FolderPathChanged()
+            WarsFolderPathChanged()
         End If
     End Sub
-    Private Sub FolderPathChanged()
+    Private Sub WarsFolderPathChanged()
         If My.Computer.FileSystem.FileExists(txtWarsFolder.Text & "\Bin32\CrysisWarsDedicatedServer.exe") Then
             WarsFolder = txtWarsFolder.Text
         Else
@@ -113,7 +113,7 @@ Public Class frmMain
             WarsFolder = ""
         End If
     End Sub
-    Private Sub FolderPathChanged2()
+    Private Sub RootFolderPathChanged()
         RootFolder = txtRootFolder.Text
     End Sub
     Private Sub cmdExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdExit.Click
@@ -185,7 +185,7 @@ Public Class frmMain
         FolderBrowser.SelectedPath = Application.StartupPath
         If FolderBrowser.ShowDialog() = Windows.Forms.DialogResult.OK Then
             txtRootFolder.Text = FolderBrowser.SelectedPath
-            FolderPathChanged2()
+            RootFolderPathChanged()
         End If
     End Sub
 End Class

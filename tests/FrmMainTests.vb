@@ -136,7 +136,7 @@ Public Class FrmMainTests
     <Fact>
     Public Sub GameFolderMustHoldTheServer()
         Open()
-        Dim changed As Reflection.MethodInfo = Member("FolderPathChanged")
+        Dim changed As Reflection.MethodInfo = Member("WarsFolderPathChanged")
         Dim warsFolder As Reflection.FieldInfo = Member("WarsFolder")
         Dim refused As Boolean = False
         Using closer As New Timer With {.Interval = 100}
@@ -164,7 +164,7 @@ Public Class FrmMainTests
     Public Sub RootFolderIsPassedToServer()
         Open()
         Window.txtRootFolder.Text = "/srv/other root"
-        CType(Member("FolderPathChanged2"), Reflection.MethodInfo).Invoke(Window, Nothing)
+        CType(Member("RootFolderPathChanged"), Reflection.MethodInfo).Invoke(Window, Nothing)
         Window.cmdStart.PerformClick()
         Assert.Equal(Started("Bin32", "-root /srv/other root -mod FalconServer +exec server.cfg"), ServerLines(1)(0))
     End Sub
