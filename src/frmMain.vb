@@ -173,8 +173,7 @@ Public Class frmMain
         ' Drops the oldest entry before adding, so the list holds at most 61 lines (61 becomes 60,
         ' then 61 again).
         If lstLog.Items.Count > 60 Then lstLog.Items.RemoveAt(0)
-        Dim rightnow As DateTime = DateTime.Now
-        lstLog.Items.Add("[" & rightnow.ToString("yyyy-MM-dd HH:mm:ss") & "] " & LogText)
+        lstLog.Items.Add("[" & DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss") & "] " & LogText)
         ' Selecting and then clearing the newest line scrolls it into view without leaving a
         ' highlighted row.
         lstLog.SetSelected(lstLog.Items.Count - 1, True)
